@@ -1,5 +1,5 @@
 <%@ Page Language="VB" MasterPageFile="~/Radiology/RadiologyMaster.master"
-    AutoEventWireup="false" CodeFile="RadiologyResultStatus.aspx.vb" Inherits="Radiology_RadiologyResultStatus" %>
+    AutoEventWireup="false" CodeBehind="RadiologyResultStatus.aspx.vb" Inherits="Radiology_RadiologyResultStatus" %>
 
 <asp:Content ID="Content1" ContentPlaceHolderID="head" runat="Server">
     <script src="js/RadiologyResultstatus.js" type="text/javascript"></script>
@@ -65,7 +65,7 @@
     
      <input type="hidden" id="hdnPageAutoRefresh" runat="server" />
      <div id="SummaryDiv" style="width: 100%; padding: 2px !important;box-sizing:border-box;margin-top:0px">
-        <asp:UpdatePanel ID="UpdParameter" runat="server" style="width: 100%;margin-top:0px !important;">
+        <asp:UpdatePanel ID="UpdParameter" runat="server">
             <ContentTemplate>
                 <div style="width:100%">
                         <table id="TabDetailsForRadiologyList" style="width: 100%;padding: 7px;margin-top:-3px;background-color: #26B99A;">
@@ -363,7 +363,7 @@
             text-align: left; padding-top: 3%; padding-bottom: 2%; font-size: 12px; font-weight: bold;
             display: none;"> 
         </div>
-        <div id="divEditedDates" runat="server" style="box-sizing: border-box; width: 30%; height: 95%;
+        <div id="divEditedDates" runat="server" style="box-sizing: border-box; width: 30%;
                 float: left; background-color: rgb(255, 255, 255); z-index: 1000; color: black;
                 padding: 5px; max-height: 90vh; height: 86vh; border: 1px solid #dedede; overflow-y: auto;">
             </div>
