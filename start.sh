@@ -9,10 +9,13 @@ port=${PORT:-8080}
 export PGPASSWORD=radiology
 
 stop() {
-  for name in nginx fastcgi; do
-    if [ -f "$run/$name.pid" ]; then kill "$(cat "$run/$name.pid")" 2>/dev/null || true; rm -f "$run/$name.pid"; fi
+  for name in nginx fastcgi postgres; do
+    [ -f "$run/$name.pid" ] || continue
+    pid=$(cat "$run/$name.pid")
+    kill "$pid" 2>/dev/null || true
+    while kill -0 "$pid" 2>/dev/null; do sleep 0.2; done
+    rm -f "$run/$name.pid"
   done
-  if [ -f "$run/postgres.pid" ]; then kill "$(cat "$run/postgres.pid")" 2>/dev/null || true; rm -f "$run/postgres.pid"; fi
 }
 stop
 [ "${1:-}" = stop ] && exit 0
