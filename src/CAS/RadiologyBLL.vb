@@ -83,11 +83,11 @@ Namespace Cylaza.Mediware.CAS.Core
 
         ''' <summary>Replaces the radiologists of the studies (comma lists) with those given; docode: the doctor who assigns</summary>
         Public Function AssignStudy(radiologists As List(Of Domain.AssignStudy), docode As String, bmcslno As String, bmccnt As String, pdcode As String) As Object
-            DataAccess.Execute("DELETE FROM assignstudy WHERE (bmc_slno, bmc_cnt, pd_code) IN (" & Studies & ");" &
-                "INSERT INTO assignstudy (bmc_slno, bmc_cnt, pd_code, do_code, as_assignedby) SELECT studies.*, radiologist, @p4 FROM (" & Studies & ") studies, unnest(@p3) radiologist;" &
+            Return DataAccess.Execute("DELETE FROM assignstudy WHERE (bmc_slno, bmc_cnt, pd_code) IN (" & Studies & ");" &
+                "INSERT INTO assignstudy (bmc_slno, bmc_cnt, pd_code, do_code, as_assignedby) SELECT bmc_slno, bmc_cnt, pd_code, radiologist, @p4 FROM billdetl, unnest(@p3) radiologist" &
+                " WHERE (bmc_slno, bmc_cnt, pd_code) IN (" & Studies & ");" &
                 "UPDATE billdetl SET bmc_assignstudy = CASE WHEN cardinality(@p3) > 0 THEN 'Y' ELSE 'N' END WHERE (bmc_slno, bmc_cnt, pd_code) IN (" & Studies & ")",
-                bmcslno, bmccnt, pdcode, radiologists.Select(Function(r) r.DO_CODE).ToArray(), docode)
-            Return True
+                bmcslno, bmccnt, pdcode, radiologists.Select(Function(r) r.DO_CODE).ToArray(), docode) > 0
         End Function
 
         ''' <summary>Saves the tag (when named) and the sub-tags under their tag, or under the new tag where they name none</summary>
