@@ -30,6 +30,11 @@ Public Class WorklistTests
         Assert.Equal("Y", s.Value("hdnPageAutoRefresh"))
         Assert.DoesNotContain("title='Verified Report'", s.Html) ' no right to modify after verification
         Assert.Equal({"CHACKO VARGHESE", "DEVI NAIR"}, s.Rows()) ' RAD2 has the X-ray group only
+        ' a hospital whose PACS link takes user and password, and whose outlet has no order numbers
+        s = Site.SignIn("CLINIC")
+        Assert.Equal({"GEORGE PAUL"}, s.Rows())
+        Assert.Contains("href='http://localhost/pacs/open?PatientID=201&Username=clinic&Password=secret'", s.Html)
+        Assert.Contains("$('.HidOrder').hide();", s.Html)
     End Sub
 
     <Fact>
