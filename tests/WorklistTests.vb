@@ -30,9 +30,9 @@ Public Class WorklistTests
         Assert.Equal("Y", s.Value("hdnPageAutoRefresh"))
         Assert.DoesNotContain("title='Verified Report'", s.Html) ' no right to modify after verification
         Assert.Equal({"CHACKO VARGHESE", "DEVI NAIR"}, s.Rows()) ' RAD2 has the X-ray group only
-        ' a hospital whose PACS link takes user and password, and whose outlet has no order numbers
+        ' a hospital whose PACS link takes user and password, and whose outlet has no order numbers; a user given no groups sees all
         s = Site.SignIn("CLINIC")
-        Assert.Equal({"GEORGE PAUL"}, s.Rows())
+        Assert.Equal({"GEORGE PAUL", "HANNA ISSAC"}, s.Rows())
         Assert.Contains("href='http://localhost/pacs/open?PatientID=201&Username=clinic&Password=secret'", s.Html)
         Assert.Contains("$('.HidOrder').hide();", s.Html)
     End Sub

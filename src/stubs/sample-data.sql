@@ -9,7 +9,7 @@ INSERT INTO doctor VALUES ('D1', 'DR. ANIL MENON', 'Y', 'H1'), ('D2', 'DR. BEENA
   ('R1', 'DR. RAVI SHANKAR', 'Y', 'H1'), ('R2', 'DR. SARA JOHN', 'Y', 'H1'), ('R3', 'DR. OTHER RADIOLOGIST', 'Y', 'H1');
 INSERT INTO userradiolink VALUES ('ADMIN', 'R1'), ('ADMIN', 'R2'), ('RAD2', 'R3');
 INSERT INTO progroup VALUES ('G1', 'CT SCAN', 'R'), ('G2', 'ULTRASOUND', 'R'), ('G3', 'X-RAY', 'R'), ('G9', 'HAEMATOLOGY', 'L');
-INSERT INTO userprogroup VALUES ('ADMIN', 'G1'), ('ADMIN', 'G2'), ('ADMIN', 'G3'), ('RAD2', 'G3'), ('CLINIC', 'G3');
+INSERT INTO userprogroup VALUES ('ADMIN', 'G1'), ('ADMIN', 'G2'), ('ADMIN', 'G3'), ('RAD2', 'G3');
 INSERT INTO procategory VALUES ('C1', 'ROUTINE', 'R', 'Y'), ('C2', 'EMERGENCY', 'R', 'Y'), ('C9', 'LAB ROUTINE', 'L', 'Y');
 INSERT INTO prodescription VALUES ('P1', 'CT CHEST', 'G1', 'C1'), ('P2', 'CT ABDOMEN', 'G1', 'C1'), ('P3', 'USG ABDOMEN', 'G2', 'C2'),
   ('P4', 'X-RAY CHEST PA', 'G3', 'C1'), ('P5', 'X-RAY KNEE AP', 'G3', 'C2'), ('P9', 'COMPLETE BLOOD COUNT', 'G9', 'C9');
@@ -20,7 +20,8 @@ INSERT INTO billmast VALUES
   ('4', '000104', '0000000104', 'DEVI NAIR', 'F', '28Y', 'HILL VIEW', '9847000104', 'CA', 'D2', 'H1', 'O1'),
   ('5', '000090', '0000000090', 'ELIAS JOSEPH', 'M', '51Y', 'BEACH ROAD', '9847000090', 'CA', 'D1', 'H1', 'O1'),
   ('6', '000105', '0000000105', 'FATHIMA RAHIM', 'F', '40Y', 'MG ROAD', '9847000105', 'CA', 'D1', 'H1', 'O1'),
-  ('7', '000201', '0000000201', 'GEORGE PAUL', 'M', '70Y', 'RIVER SIDE', '9847000201', 'CA', NULL, 'H2', 'O2');
+  ('7', '000201', '0000000201', 'GEORGE PAUL', 'M', '70Y', 'RIVER SIDE', '9847000201', 'CA', NULL, 'H2', 'O2'),
+  ('8', '000202', '0000000202', 'HANNA ISSAC', 'F', '35Y', 'RIVER SIDE', '9847000202', 'CA', NULL, 'H2', 'O2');
 INSERT INTO billdetl VALUES
   ('1', '1', 'P1', CURRENT_DATE, 'RO101', 'N', NULL, NULL, 'N', 'L1', 'Cough for two weeks', NULL),
   ('1', '2', 'P2', CURRENT_DATE, 'RO102', 'Y', 'N', NULL, 'N', 'L1', NULL, 'With contrast'),
@@ -29,7 +30,8 @@ INSERT INTO billdetl VALUES
   ('4', '1', 'P5', CURRENT_DATE, 'RO105', 'Y', 'R', NULL, 'N', NULL, NULL, NULL),
   ('5', '1', 'P4', CURRENT_DATE - 1, 'RO090', 'Y', 'R', NULL, 'N', NULL, NULL, NULL),
   ('6', '1', 'P9', CURRENT_DATE, NULL, 'N', NULL, NULL, 'N', NULL, NULL, NULL),
-  ('7', '1', 'P4', CURRENT_DATE, NULL, 'N', NULL, NULL, 'N', NULL, NULL, NULL);
+  ('7', '1', 'P4', CURRENT_DATE, NULL, 'N', NULL, NULL, 'N', NULL, NULL, NULL),
+  ('8', '1', 'P9', CURRENT_DATE, NULL, 'N', NULL, NULL, 'N', NULL, NULL, NULL);
 INSERT INTO scanresult VALUES
   ('2', '1', 'P3', 'S103', 'Y', 'N', 'N', NULL, now(), 'Liver normal in size and echotexture.', 'N', 'R', NULL, NULL, NULL),
   ('3', '1', 'P4', 'S104', 'Y', 'Y', 'Y', 'ADMIN', now(), 'No active lung lesion. Heart size normal.', 'Y', 'R', 'PATIENT', now(), NULL),
