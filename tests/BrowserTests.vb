@@ -23,7 +23,7 @@ Public Class BrowserTests
     End Sub
 
     Private Sub SignIn(query As String)
-        driver.Navigate().GoToUrl(If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080") & Site.PageUrl & query)
+        driver.Navigate().GoToUrl(Site.BaseUrl & Site.PageUrl & query)
         driver.FindElement(By.Id("txtUser")).SendKeys("ADMIN")
         driver.FindElement(By.Id("btnSignIn")).Click()
     End Sub
@@ -31,6 +31,12 @@ Public Class BrowserTests
     Private Function Find(css As String) As IWebElement
         Return wait.Until(Function(d) d.FindElements(By.CssSelector(css)).FirstOrDefault(Function(e) e.Displayed))
     End Function
+
+    ''' <summary>Sets From a day back with the date picker's keys</summary>
+    Private Sub PickYesterdayAsFrom()
+        Find("[id$=_txtFromDate]").Click()
+        Find("[id$=_txtFromDate]").SendKeys(Keys.Control & Keys.Left & Keys.Enter)
+    End Sub
 
     Private Function Rows() As String
         Return String.Join("|", driver.FindElements(By.CssSelector("td.chkpatname")).Select(Function(e) e.Text.Trim()))
@@ -42,6 +48,19 @@ Public Class BrowserTests
         Find("#divLookup a[href*=""'" & item & "'""], #divLookup a[onclick*=""'" & item & "'""]").Click()
     End Sub
 
+''' <summary>Clicks the dialog's first button, then waits until the list is searched again and the row's cell holds the text</summary>
+    Private Sub SaveAndSeeInRow(name As String, cell As String, text As String)
+        Dim before As IWebElement = RowOf(name)
+        Find(".ui-dialog-buttonpane button").Click()
+        wait.Until(Function(d)
+                       Try
+                           Return before.Displayed AndAlso False
+                       Catch ex As StaleElementReferenceException
+                           Return RowOf(name).FindElement(By.CssSelector(cell)).Text.Contains(text)
+                       End Try
+                   End Function)
+    End Sub
+
     Private Function RowOf(name As String) As IWebElement
         Return driver.FindElement(By.XPath("//tr[td[@title='" & name & "']]"))
     End Function
@@ -50,11 +69,10 @@ Public Class BrowserTests
     Public Sub DatePickerLookUpAndSearchWorkWithNoScriptError()
         SignIn("?DoCode=1")
         Assert.Empty(driver.Manage().Logs.GetLog(LogType.Browser).Where(Function(l) l.Level = LogLevel.Severe AndAlso Not l.Message.Contains("favicon")))
-        Find("[id$=_txtFromDate]").Click()
-        Find("[id$=_txtFromDate]").SendKeys(Keys.Control & Keys.Left & Keys.Enter) ' the date picker's day back
+        PickYesterdayAsFrom()
         Assert.Equal(Date.Now.AddDays(-1).ToString("dd/MM/yyyy", Globalization.CultureInfo.InvariantCulture), Find("[id$=_txtFromDate]").GetAttribute("value"))
         LookUp("[id$=_txtTest]", "x-ray ch", "X-RAY CHEST PA")
-        Assert.Equal("P4", driver.FindElement(By.CssSelector("[id$=_hdnTest]")).GetAttribute("value"))
+        wait.Until(Function(d) d.FindElement(By.CssSelector("[id$=_hdnTest]")).GetAttribute("value") = "P4") ' the item's link runs after the click
         Find("[id$=_btnSearch]").Click()
         wait.Until(Function(d) Rows() = "ELIAS JOSEPH|CHACKO VARGHESE")
     End Sub
@@ -62,20 +80,17 @@ Public Class BrowserTests
     <Fact>
     Public Sub DialogsAssignSetThePriorityAndTagAStudy()
         SignIn("?DoCode=1")
-        Find("[id$=_txtFromDate]").Click()
-        Find("[id$=_txtFromDate]").SendKeys(Keys.Control & Keys.Left & Keys.Enter)
+        PickYesterdayAsFrom()
         Find("[id$=_btnSearch]").Click()
         wait.Until(Function(d) Rows().StartsWith("ELIAS JOSEPH"))
 
         RowOf("ELIAS JOSEPH").FindElement(By.CssSelector(".btnAssign")).Click()
         LookUp("#txtRadiologist", "sara", "DR. SARA JOHN")
-        Find(".ui-dialog-buttonpane button").Click() ' Assign
-        wait.Until(Function(d) RowOf("ELIAS JOSEPH").FindElement(By.CssSelector(".chkAssignedto")).Text.Contains("DR. SARA JOHN"))
+        SaveAndSeeInRow("ELIAS JOSEPH", ".chkAssignedto", "DR. SARA JOHN") ' Assign
 
         RowOf("ELIAS JOSEPH").FindElement(By.CssSelector(".btnPriority")).Click()
         Find("[id$=_cmbPriority] option[value=L]").Click()
-        Find(".ui-dialog-buttonpane button").Click() ' Save
-        wait.Until(Function(d) RowOf("ELIAS JOSEPH").FindElement(By.CssSelector(".chkPriority")).Text.Contains("Low"))
+        SaveAndSeeInRow("ELIAS JOSEPH", ".chkPriority", "Low") ' Save
 
         RowOf("ELIAS JOSEPH").FindElement(By.CssSelector(".clsTags")).Click()
         Find("#txtNewTag").SendKeys("WATCH")

@@ -11,13 +11,13 @@ Imports System.Web.Script.Serialization
 Public Class Site
     Public Const PageUrl As String = "/Radiology/RadiologyResultStatus.aspx"
     Public Const Prefix As String = "ctl00$ContentPlaceHolder1$"
+    Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
     Private ReadOnly client As HttpClient
     Private lastUrl As Uri
     Public Html As String
 
     Public Sub New()
-        Dim baseUrl As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
-        client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(baseUrl)}
+        client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(BaseUrl)}
     End Sub
 
     ''' <summary>Opens the page, signing in as the user on the way, as the sign-in page returns to it</summary>
