@@ -19,6 +19,7 @@ Public Class PageMethodTests
         Assert.DoesNotContain("LAB ROUTINE", categories) ' radiology categories only
         Assert.Contains("InsertDoctor('DR. ANIL MENON','D1');", Lookup(s, "ReferDr", "anil"))
         Assert.Contains("No Data Found", Lookup(s, "ReferDr", "retired")) ' inactive doctors are left out
+        Assert.Contains("InsertDoctor('DR. JOSE D\u0027SOUZA','D4');", Lookup(s, "ReferDr", "souza")) ' a quote in a name ends no script string
         Dim radiologists As String = Lookup(s, "Radiologist", "")
         Assert.Contains("InsertRadiolgist('DR. RAVI SHANKAR','R1');", radiologists)
         Assert.Contains("InsertRadiolgist('DR. SARA JOHN','R2');", radiologists)
@@ -65,6 +66,11 @@ Public Class PageMethodTests
         Assert.Equal("Success", s.CallMethod("saveTagRadiology", New With {study.bmcslno, study.bmccnt, study.pdcode, .tagname = "", .subtaglist = ",HEALED," & tagNo & "~"}))
         Assert.Contains("(3) HEALED", s.CallMethod("LoadTag", study))
         Assert.Equal({"DEVI NAIR"}, s.Click("btnSearch", {"txtTagSearch", "review"}))
+        ' names are shown as text: the markup in them is not run, and a quote ends no attribute
+        Dim lab = New With {.bmcslno = "6", .bmccnt = "1", .pdcode = "P9"}
+        Assert.Equal("Success", s.CallMethod("saveTagRadiology", New With {lab.bmcslno, lab.bmccnt, lab.pdcode, .tagname = "<b>LOUD</b>", .subtaglist = ",SAY ""HI"",0~"}))
+        Assert.Matches("&lt;b&gt;LOUD&lt;/b&gt;</td>(.|\n)*\(1\) SAY &quot;HI&quot;</td>", s.CallMethod("LoadTag", lab))
+        Assert.Contains("InsertRadiolgyTag('SAY \&quot;HI\&quot;');""><span style='color:red'>say</span> &quot;HI&quot;</a>", Lookup(s, "RadiologyTag", "say"))
 
         Dim other As Site = Site.SignIn("RAD2")
         Dim seen As String = other.CallMethod("LoadTag", study)

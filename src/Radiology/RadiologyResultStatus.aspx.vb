@@ -157,7 +157,7 @@ Public Class Radiology_RadiologyResultStatus
             End If
 
 
-            If DateDiff("s", dtFrmdate, dtToDate) < 0 Then
+            If txtToDate.Value.Trim().Length > 0 AndAlso DateDiff("s", dtFrmdate, dtToDate) < 0 Then
                 _genFun.RunScript(Me, "ShowError('Warning','From date cannot be greater than To date');", True)
                 Exit Sub
             End If
@@ -385,7 +385,7 @@ Public Class Radiology_RadiologyResultStatus
                     strquery.AppendLine("<Ul>")
                 End If
                 For Each item As DataRow In dt.Rows
-                    strquery.AppendLine("<li><a href=""javascript:InsertProc('" + item("PDC_DESC").ToString() + "','" & item("pd_code") & "');"">" & Regex.Replace(item("PDC_DESC").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strquery.AppendLine("<li><a href=""javascript:InsertProc('" + item("PDC_DESC").ToString() + "','" & item("pd_code") & "');"">" & Regex.Replace(item("PDC_DESC").ToString(), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("</Ul>")
@@ -402,7 +402,7 @@ Public Class Radiology_RadiologyResultStatus
                     strquery.AppendLine("<Ul>")
                 End If
                 For Each item As DataRow In dt.Rows
-                    strquery.AppendLine("<li><a href="" javascript:InsertProGroup('" + item("PGC_DESC").ToString() + "','" & item("PG_CODE") & "');""> " & Regex.Replace(item("PGC_DESC").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strquery.AppendLine("<li><a href="" javascript:InsertProGroup('" + item("PGC_DESC").ToString() + "','" & item("PG_CODE") & "');""> " & Regex.Replace(item("PGC_DESC").ToString(), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("</Ul>")
@@ -420,7 +420,7 @@ Public Class Radiology_RadiologyResultStatus
                     strquery.AppendLine("<Ul>")
                 End If
                 For Each item As DataRow In dt.Rows
-                    strquery.AppendLine("<li><a href="" javascript:InsertProCategory('" + item("PCC_DESC").ToString() + "','" & item("PC_CODE") & "');""> " & Regex.Replace(item("PCC_DESC").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                    strquery.AppendLine("<li><a href="" javascript:InsertProCategory('" + item("PCC_DESC").ToString() + "','" & item("PC_CODE") & "');""> " & Regex.Replace(item("PCC_DESC").ToString(), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter").ToString() + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                 Next
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("</Ul>")
@@ -436,7 +436,7 @@ Public Class Radiology_RadiologyResultStatus
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                     For Each item As DataRow In dt.Rows
-                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgist('" & item("DOC_NAME") & "','" & item("do_Code") & "');"">" & Regex.Replace(item("DOC_NAME").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgist('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item("DOC_NAME").ToString())) & "','" & item("do_Code") & "');"">" & Regex.Replace(item("DOC_NAME").ToString(), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                     Next
                     strquery.AppendLine("</Ul>")
                 Else
@@ -456,7 +456,7 @@ Public Class Radiology_RadiologyResultStatus
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                     For Each item As DataRow In dt.Rows
-                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & item("DOCNAME") & "','" & item("doCode") & "');"">" & Regex.Replace(item("DOCNAME").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDoctor('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item("DOCNAME").ToString())) & "','" & item("doCode") & "');"">" & Regex.Replace(item("DOCNAME").ToString(), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                     Next
                     strquery.AppendLine("</Ul>")
                 Else
@@ -473,7 +473,7 @@ Public Class Radiology_RadiologyResultStatus
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                     For Each item As DataRow In dt.Rows
-                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgyTag('" & item("TRC_NAME") & "');"">" & Regex.Replace(item("TRC_NAME").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgyTag('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item("TRC_NAME").ToString())) & "');"">" & Regex.Replace(HttpUtility.HtmlEncode(item("TRC_NAME").ToString()), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                     Next
                     strquery.AppendLine("</Ul>")
 
@@ -488,7 +488,7 @@ Public Class Radiology_RadiologyResultStatus
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                     For Each item As DataRow In dt.Rows
-                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgyTagSearch('" & item("TRC_NAME") & "');"">" & Regex.Replace(item("TRC_NAME").ToString(), paramData("sFilter").Replace(".", "\."), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
+                        strquery.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertRadiolgyTagSearch('" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(item("TRC_NAME").ToString())) & "');"">" & Regex.Replace(HttpUtility.HtmlEncode(item("TRC_NAME").ToString()), Regex.Escape(paramData("sFilter")), "<span style='color:red'>" + paramData("sFilter") + "</span>", RegexOptions.IgnoreCase) & "</a></li>")
                     Next
                     strquery.AppendLine("</Ul>")
 
@@ -687,7 +687,7 @@ Public Class Radiology_RadiologyResultStatus
                         r = r + 1
                         sbTag.AppendLine(" <tr>")
                         sbTag.AppendLine("  <td>" & r & "</td>")
-                        sbTag.AppendLine("  <td class='txtSubTag'>" & Data("TRC_NAME") & "</td>")
+                        sbTag.AppendLine("  <td class='txtSubTag'>" & HttpUtility.HtmlEncode(Data("TRC_NAME").ToString()) & "</td>")
                         sbTag.AppendLine("  <td><input type='text' id='txtSubTag' class='txtSubTag'  style='display:none;margin-left:2px;' data-trno='" & Data("TRN_NO") & "'/></td>")
                         If Data("US_CODE").ToString = HttpContext.Current.Session("UserCode") Then
                             sbTag.AppendLine("  <td><img src='../img/clear.png' class='btnDelete NewButton' data-code='" & Data("TRN_NO") & "' data-bmcslno='" & bmcslno & "' ")
@@ -711,7 +711,7 @@ Public Class Radiology_RadiologyResultStatus
                                 k = k + 1
                                 sbTag.AppendLine(" <tr>")
                                 sbTag.AppendLine("  <td></td>")
-                                sbTag.AppendLine("  <td>" & "(" & k & ") " & dat("TRC_NAME") & "</td>")
+                                sbTag.AppendLine("  <td>" & "(" & k & ") " & HttpUtility.HtmlEncode(dat("TRC_NAME").ToString()) & "</td>")
                                 sbTag.AppendLine("  <td></td>")
                                 If Data("US_CODE").ToString = HttpContext.Current.Session("UserCode") Then
                                     sbTag.AppendLine("  <td><img src='../img/clear.png' class='btnDelete NewButton' data-code='" & dat("TRN_NO") & "' data-bmcslno='" & bmcslno & "' ")

@@ -5,7 +5,7 @@ INSERT INTO usermenu VALUES ('H1', 'ADMIN', 'RD', 'MODIFY_AFTER_VERIFCATION');
 INSERT INTO radiologyparameter VALUES ('H1', 'O1', 'Y'), ('H2', 'O2', 'N');
 INSERT INTO hospitalsettings VALUES ('H1', 'http://localhost/pacs/viewer?PatientID=', 'Format-1', 'pacs', 'pacs'),
   ('H2', 'http://localhost/pacs/open?', 'Format-4', 'clinic', 'secret');
-INSERT INTO doctor VALUES ('D1', 'DR. ANIL MENON', 'Y', 'H1'), ('D2', 'DR. BEENA THOMAS', 'Y', 'H1'), ('D3', 'DR. RETIRED DOCTOR', 'N', 'H1'),
+INSERT INTO doctor VALUES ('D1', 'DR. ANIL MENON', 'Y', 'H1'), ('D2', 'DR. BEENA THOMAS', 'Y', 'H1'), ('D3', 'DR. RETIRED DOCTOR', 'N', 'H1'), ('D4', 'DR. JOSE D''SOUZA', 'Y', 'H1'),
   ('R1', 'DR. RAVI SHANKAR', 'Y', 'H1'), ('R2', 'DR. SARA JOHN', 'Y', 'H1'), ('R3', 'DR. OTHER RADIOLOGIST', 'Y', 'H1');
 INSERT INTO userradiolink VALUES ('ADMIN', 'R1'), ('ADMIN', 'R2'), ('RAD2', 'R3');
 INSERT INTO progroup VALUES ('G1', 'CT SCAN', 'R'), ('G2', 'ULTRASOUND', 'R'), ('G3', 'X-RAY', 'R'), ('G9', 'HAEMATOLOGY', 'L');
