@@ -33,8 +33,11 @@ Namespace Cylaza.Mediware.CAS.Core
     End Class
 
     Public Class SettingsBLL
+        ''' <summary>The settings of the signed-in user's hospital, read once a request (the list asks for them on each row)</summary>
         Public Function GetHospitalSettings() As HospitalSettingsDto
-            Dim dto As New HospitalSettingsDto
+            Dim dto As HospitalSettingsDto = TryCast(HttpContext.Current.Items("HospitalSettings"), HospitalSettingsDto)
+            If dto IsNot Nothing Then Return dto
+            dto = New HospitalSettingsDto
             Dim dt As DataTable = DataAccess.GetDataTable("SELECT pacslink, pacslinkformat, pacsusername, pacspassword FROM hospitalsettings WHERE ho_code = @p0", HttpContext.Current.Session("HoCode"))
             If dt.Rows.Count > 0 Then
                 dto.PacsLink = dt.Rows(0)("pacslink").ToString()
@@ -42,6 +45,7 @@ Namespace Cylaza.Mediware.CAS.Core
                 dto.PacsUserName = dt.Rows(0)("pacsusername").ToString()
                 dto.PacsPassword = dt.Rows(0)("pacspassword").ToString()
             End If
+            HttpContext.Current.Items("HospitalSettings") = dto
             Return dto
         End Function
     End Class
