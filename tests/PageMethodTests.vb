@@ -1,4 +1,4 @@
-''' <summary>Jobs 4-7: the page methods that the page's script calls</summary>
+''' <summary>The page methods that the page's script calls</summary>
 Public Class PageMethodTests
 
     Private Shared Function Lookup(s As Site, type As String, filter As String) As String

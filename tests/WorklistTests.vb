@@ -1,6 +1,6 @@
 Imports System.Globalization
 
-''' <summary>Jobs 1-3: open the worklist, search it, clear the filters (sample data of stubs/sample-data.sql)</summary>
+''' <summary>Open the worklist, search it, clear the filters (sample data of stubs/sample-data.sql)</summary>
 Public Class WorklistTests
     Private ReadOnly Today As String = Date.Now.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
     Private ReadOnly TodaysRows As String() = {"ARUN KUMAR", "ARUN KUMAR", "BINDU MATHEW", "CHACKO VARGHESE", "DEVI NAIR"}
