@@ -50,13 +50,4 @@ Namespace Cylaza.Mediware.CAS.Core
         End Function
     End Class
 
-    Public Class PAssessmentBLL
-    End Class
-
-    Public Class InvestigationBLL
-    End Class
-
-    Public Class InsuranceBLL
-    End Class
-
 End Namespace

@@ -367,10 +367,7 @@ Public Class Radiology_RadiologyResultStatus
 #End Region
     <WebMethod()>
     Public Shared Function LoadAjax(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim LbllBll As New PAssessmentBLL()
         Dim strResult As String
-        Dim ObjInsBll As New InvestigationBLL
-        Dim InsBll As New InsuranceBLL
         Dim dt As New DataTable
         Dim strquery As New Text.StringBuilder
         Dim oLabBll As New RadiologyBLL()
@@ -525,7 +522,6 @@ Public Class Radiology_RadiologyResultStatus
         Dim oGen As New GenFunction
         Dim strResult As String
         Dim lstassignPro As New List(Of AssignStudy)
-        Dim intCount As Integer = 0
         Dim intCnt As Integer
         Try
             Dim strDrList() As String = paramData("RadiologistDetails").ToString.Split(CType("~", Char))
@@ -662,10 +658,7 @@ Public Class Radiology_RadiologyResultStatus
         Try
             Dim sbTag As New Text.StringBuilder
             Dim dt As New DataTable
-            Dim dtdOCTORS As New DataTable
-            Dim Doctors As New DoctorBLL
             Dim objRadiologyBll As New RadiologyBLL
-            Dim dtTags As New DataTable
 
             dt = objRadiologyBll.GetTagRadiology("", bmcslno, bmccnt, pdcode, "N")
             If dt.Rows.Count > 0 Then
@@ -816,12 +809,8 @@ Public Class Radiology_RadiologyResultStatus
         Dim oGen As New GenFunction
         Dim strResult As String
         Try
-            Dim sbTag As New Text.StringBuilder
             Dim dt As New DataTable
-            Dim dtdOCTORS As New DataTable
-            Dim Doctors As New DoctorBLL
             Dim objRadiologyBll As New RadiologyBLL
-            Dim dtTags As New DataTable
 
             dt = objRadiologyBll.GetRadiologyPriority(pdcode, bmcslno, bmccnt)
             If dt.Rows.Count > 0 Then
