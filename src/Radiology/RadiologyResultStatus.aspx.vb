@@ -370,14 +370,14 @@ Public Class Radiology_RadiologyResultStatus
         Dim strResult As String
         Dim dt As New DataTable
         Dim strquery As New Text.StringBuilder
-        Dim oLabBll As New RadiologyBLL()
+        Dim oRadBll As New RadiologyBLL()
 
         strquery.Append("")
         Try
 
             Dim sType As String = paramData("Type")
             If sType = "Test" Then
-                dt = oLabBll.GetRadiologyProcedures(HttpContext.Current.Session("HoCode"), paramData("sFilter"))
+                dt = oRadBll.GetRadiologyProcedures(HttpContext.Current.Session("HoCode"), paramData("sFilter"))
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                 End If
@@ -394,7 +394,7 @@ Public Class Radiology_RadiologyResultStatus
 
 
             ElseIf sType = "Progroup" Then
-                dt = oLabBll.GetRadiologyProgroup(HttpContext.Current.Session("HoCode"), paramData("sFilter"))
+                dt = oRadBll.GetRadiologyProgroup(HttpContext.Current.Session("HoCode"), paramData("sFilter"))
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                 End If
@@ -412,7 +412,7 @@ Public Class Radiology_RadiologyResultStatus
 
 
             ElseIf sType = "ProCategory" Then
-                dt = oLabBll.GetProcedureCategory("R", "Y")
+                dt = oRadBll.GetProcedureCategory("R", "Y")
                 If dt.Rows.Count > 0 Then
                     strquery.AppendLine("<Ul>")
                 End If
@@ -524,7 +524,7 @@ Public Class Radiology_RadiologyResultStatus
         Dim lstassignPro As New List(Of AssignStudy)
         Dim intCnt As Integer
         Try
-            Dim strDrList() As String = paramData("RadiologistDetails").ToString.Split(CType("~", Char))
+            Dim strDrList() As String = paramData("RadiologistDetails").ToString.Split("~"c)
             Dim arrList As New ArrayList()
             If True Then
                 For Each item As String In strDrList
@@ -534,8 +534,8 @@ Public Class Radiology_RadiologyResultStatus
                 Next
                 For Each selarr As Object In arrList
                     intCnt += 1
-                    Dim firstfourCh As String = selarr.ToString().Substring(0, 1)
-                    If (firstfourCh = ",") Then
+                    Dim firstCh As String = selarr.ToString().Substring(0, 1)
+                    If (firstCh = ",") Then
                         selarr = selarr.ToString().Remove(0, 1)
                     End If
                     Dim strval() As String = selarr.Split(",")
@@ -604,17 +604,17 @@ Public Class Radiology_RadiologyResultStatus
         Dim strResult As String
         Dim lstSubTag As New List(Of AddSubTag)
         Try
-            Dim strDrList() As String = subtaglist.ToString.Split(CType("~", Char))
+            Dim strSubTagList() As String = subtaglist.ToString.Split("~"c)
             Dim arrList As New ArrayList()
             If True Then
-                For Each item As String In strDrList
+                For Each item As String In strSubTagList
                     If (item <> "") Then
                         arrList.Add(item)
                     End If
                 Next
                 For Each selarr As Object In arrList
-                    Dim firstfourCh As String = selarr.ToString().Substring(0, 1)
-                    If (firstfourCh = ",") Then
+                    Dim firstCh As String = selarr.ToString().Substring(0, 1)
+                    If (firstCh = ",") Then
                         selarr = selarr.ToString().Remove(0, 1)
                     End If
                     Dim strval() As String = selarr.Split(",")
