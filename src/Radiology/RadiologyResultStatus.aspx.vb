@@ -522,7 +522,6 @@ Public Class Radiology_RadiologyResultStatus
         Dim oGen As New GenFunction
         Dim strResult As String
         Dim lstassignPro As New List(Of AssignStudy)
-        Dim intCnt As Integer
         Try
             Dim strDrList() As String = paramData("RadiologistDetails").ToString.Split("~"c)
             Dim arrList As New ArrayList()
@@ -533,7 +532,6 @@ Public Class Radiology_RadiologyResultStatus
                     End If
                 Next
                 For Each selarr As Object In arrList
-                    intCnt += 1
                     Dim firstCh As String = selarr.ToString().Substring(0, 1)
                     If (firstCh = ",") Then
                         selarr = selarr.ToString().Remove(0, 1)
@@ -547,7 +545,6 @@ Public Class Radiology_RadiologyResultStatus
             Dim dtDocs As New DataTable
             dtDocs = New RadiologyBLL().GetSavedLinkingDetails(bmcslno, bmccnt, pdcode)
             If dtDocs.Rows.Count > 0 Then
-                Dim AddstrCode As String = ""
                 For Each item As DataRow In dtDocs.Rows
                     If (bmcslno <> "") Then
                         bmcslno = bmcslno & ","
